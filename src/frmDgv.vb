@@ -112,6 +112,7 @@ Public Class frmDgv
             Else
                 sOperacao = "Ocorreu uma falha nas operações de INSERT e/ou UPDATE e/ou DELETE."
             End If
+            MsgBox(sOperacao)
         End Try
     End Sub
 
