@@ -1,5 +1,5 @@
 -- The table Clientes that frmDgv reads and writes, with three rows. They take Codigo 21 to 23, so
--- the TESTE row that btnOperacoes inserts takes Codigo 24, which its UPDATE and DELETE name.
+-- the first TESTE row that btnOperacoes inserts takes Codigo 24.
 CREATE TABLE Clientes (
     Codigo int IDENTITY(1,1) PRIMARY KEY,
     Nome nvarchar(50),

@@ -82,21 +82,24 @@ Public Class frmDgv
             Dim cmd As New SqlCommand(sSql, conn)
             cmd.CommandType = CommandType.Text
             iRegAfetados = cmd.ExecuteNonQuery()
+            ' The key the server gave the new row, for the UPDATE and DELETE below.
+            cmd.CommandText = "SELECT @@IDENTITY"
+            cmd.Parameters.AddWithValue("@Codigo", cmd.ExecuteScalar())
 
             Call carregaDataGridView()
             ' Lets the grid repaint before the modal MsgBox blocks the UI thread.
             Application.DoEvents()
             MsgBox("Clique OK para continuar com as operações...")
             'UPDATE
-            sSql = "UPDATE Clientes SET Nome = 'NOME ALTERADO' WHERE Codigo = 24"
-            ' The same command and open connection are reused, and only the SQL text changes.
+            sSql = "UPDATE Clientes SET Nome = 'NOME ALTERADO' WHERE Codigo = @Codigo"
+            ' The same command, open connection and @Codigo are reused, and only the SQL text changes.
             cmd.CommandText = sSql
             iRegAfetados += cmd.ExecuteNonQuery()
             Call carregaDataGridView()
             Application.DoEvents()
             MsgBox("Clique OK para continuar com as operações...")
             'DELETE
-            sSql = "DELETE FROM Clientes WHERE Codigo = 24"
+            sSql = "DELETE FROM Clientes WHERE Codigo = @Codigo"
             cmd.CommandText = sSql
             iRegAfetados += cmd.ExecuteNonQuery()
             Call carregaDataGridView()
@@ -106,7 +109,7 @@ Public Class frmDgv
             'SEMPRE FECHE A CONEXÃO ASSIM QUE NÃO MAIS PRECISAR DA MESMA
             conn.Close()
             ' The sum is 3 only when the insert, update and delete each touched exactly one row. A
-            ' missing Codigo 24, or an exception partway through, leaves it lower.
+            ' missing new row, or an exception partway through, leaves it lower.
             If iRegAfetados = 3 Then
                 sOperacao = "INSERT, UPDATE, e DELETE foram executados com sucesso..."
             Else
@@ -141,11 +144,11 @@ Public Class frmDgv
             dtr = cmd.ExecuteReader()
 
             With dtr
+                'Ipular/Limpar o DataGridView
+                dgvReader.Rows.Clear()
+                dgvReader.Columns.Clear()
                 ' Caso existam linhas (.HasRows)
                 If .HasRows Then
-                    'Ipular/Limpar o DataGridView
-                    dgvReader.Rows.Clear()
-                    dgvReader.Columns.Clear()
                     ' definindo as COLUNAS e sua quantidade.
                     ' (aqui no exemplo usamos a tabela Clientes)
                     'Ler cada linha do Reader até não existir mais linhas.

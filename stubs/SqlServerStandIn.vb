@@ -72,7 +72,7 @@ Module SqlServerStandIn
     End Sub
 
     ' sp_executesql: ALL_HEADERS, procedure id and option flags, then the statement, the parameter
-    ' declarations and the parameters, each as name, status flags and value; all come as NVARCHAR.
+    ' declarations and the parameters, each as name, status flags and value.
     Private Function ExecuteSql(message As Byte()) As Byte()
         Dim reader As New BinaryReader(New MemoryStream(message))
         reader.BaseStream.Position = BitConverter.ToInt32(message, 0) + 6
@@ -85,9 +85,14 @@ Module SqlServerStandIn
         Return Execute(parameters(0).Value, parameters.Skip(2))
     End Function
 
-    ' An NVARCHAR value: type, max length and collation, then a length (0xFFFF for NULL) and UTF-16.
+    ' An int value: type INTN, max length 4, then a length (0 for NULL) and the integer. An NVARCHAR
+    ' value: type, max length and collation, then a length (0xFFFF for NULL) and UTF-16.
     Private Function ReadValue(reader As BinaryReader) As Object
-        reader.ReadBytes(8)
+        If reader.ReadByte() = &H26 Then
+            reader.ReadByte()
+            Return If(reader.ReadByte() = 0, DBNull.Value, reader.ReadInt32())
+        End If
+        reader.ReadBytes(7)
         Dim size = reader.ReadUInt16()
         Return If(size = &HFFFF, DBNull.Value, Encoding.Unicode.GetString(reader.ReadBytes(size)))
     End Function
@@ -155,8 +160,9 @@ Module SqlServerStandIn
         w.Write(Done(1, 0))
     End Sub
 
-    ' What SQLite reads otherwise: INSERT without INTO, an IDENTITY key, SET IDENTITY_INSERT.
+    ' What SQLite reads otherwise: INSERT without INTO, an IDENTITY key, SET IDENTITY_INSERT, @@IDENTITY.
     Private Function ToSqlite(sql As String) As String
+        sql = Regex.Replace(sql, "@@IDENTITY\b", "last_insert_rowid()", RegexOptions.IgnoreCase)
         sql = Regex.Replace(sql, "\bINSERT\s+(?!INTO\b)", "INSERT INTO ", RegexOptions.IgnoreCase)
         sql = Regex.Replace(sql, "\bint\s+IDENTITY\s*\(\s*1\s*,\s*1\s*\)\s*PRIMARY\s+KEY", "INTEGER PRIMARY KEY AUTOINCREMENT", RegexOptions.IgnoreCase)
         Return Regex.Replace(sql, "\bSET\s+IDENTITY_INSERT\s+\w+\s+(ON|OFF)\s*;", "", RegexOptions.IgnoreCase)

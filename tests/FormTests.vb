@@ -17,7 +17,7 @@ Module FormTests
         Check("the text box shows one row's Nome, Cidade and Estado", AddressOf OneRowShowsNomeCidadeEstado)
         Check("the label shows the count of rows", AddressOf TotalShowsCount)
         Check("the operations add, rename and delete the TESTE row, then report success", AddressOf OperationsShowEachStep)
-        Check("with no row 24 the operations report the failure", AddressOf OperationsWithoutRow24Fail)
+        Check("with a client in row 24 the operations work on the new row 25 and keep that client", AddressOf OperationsKeepRow24)
         Check("a NULL Estado ends the one-row job in its error, the text box unchanged", AddressOf OneRowWithNullShowsError)
         Check("with the server down each job shows its error and the form stays usable", AddressOf ServerDownShowsErrors)
         Console.WriteLine($"{passed} passed, {failed} failed")
@@ -90,9 +90,12 @@ Module FormTests
             Not grids(2).Contains(";24=") AndAlso messages(2) = "INSERT, UPDATE, e DELETE foram executados com sucesso..."
     End Function
 
-    Private Function OperationsWithoutRow24Fail() As Boolean
+    Private Function OperationsKeepRow24() As Boolean
+        Query("INSERT INTO Clientes (Codigo,Nome) VALUES (@p0,@p1)", 24, "Outro Cliente")
         form.btnOperacoes.PerformClick()
-        Return messages.Count = 3 AndAlso messages(2) = "Ocorreu uma falha nas operações de INSERT e/ou UPDATE e/ou DELETE."
+        Return messages.Count = 3 AndAlso grids(0).Contains(";25=TESTE;") AndAlso grids(1).Contains(";25=NOME ALTERADO;") AndAlso
+            grids(2).Contains(";24=Outro Cliente;") AndAlso Not grids(2).Contains(";25=") AndAlso
+            messages(2) = "INSERT, UPDATE, e DELETE foram executados com sucesso..."
     End Function
 
     Private Function OneRowWithNullShowsError() As Boolean
@@ -113,6 +116,7 @@ Module FormTests
         Next
         settings("connSQL") = running
         form.btnTotal.PerformClick()
-        Return String.Join(",", shown) = "1,2,3,5" AndAlso form.lblTotal.Text = Query("SELECT * FROM Clientes").Rows.Count & " registros."
+        Return String.Join(",", shown) = "1,2,3,5" AndAlso messages(4) = "Ocorreu uma falha nas operações de INSERT e/ou UPDATE e/ou DELETE." AndAlso
+            form.lblTotal.Text = Query("SELECT * FROM Clientes").Rows.Count & " registros."
     End Function
 End Module
